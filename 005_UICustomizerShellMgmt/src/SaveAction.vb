@@ -1,0 +1,60 @@
+Imports UICustomizer.Configuration
+Imports UICustomizer.Common
+Imports UICustomizer.Diagnostics
+
+
+''' <summary>
+''' One configured save step: a file name and the action to perform on it, both copied from
+''' configuration and editable afterwards.
+''' </summary>
+Public Class SaveAction
+    Inherits DexDataElementWithRecord(Of SaveAction)
+
+    Private _fileName As String
+    Private _perform As String
+
+
+    Private _configAction As cfgSaveAction
+
+
+    Public Sub New(ByVal parent As SaveActions, ByVal configAction As cfgSaveAction)
+        MyBase.New(parent)
+        Me._configAction = configAction
+        Me._fileName = configAction.FileName
+        Me._perform = configAction.Perform
+    End Sub
+    ''' <summary>
+    ''' Base cleanup runs first, then the configuration reference is dropped.
+    ''' </summary>
+    Friend Overrides Sub Destroy()
+        MyBase.Destroy()
+        Me._configAction = Nothing
+
+    End Sub
+    Protected Overrides ReadOnly Property HostObject() As SaveAction
+        Get
+            Return Me
+        End Get
+    End Property
+    Public Overloads ReadOnly Property Parent() As SaveActions
+        Get
+            Return MyBase.Parent
+        End Get
+    End Property
+    Public Property FileName() As String
+        Get
+            Return Me._fileName
+        End Get
+        Set(ByVal value As String)
+            Me._fileName = value
+        End Set
+    End Property
+    Public Property Perform() As String
+        Get
+            Return Me._perform
+        End Get
+        Set(ByVal value As String)
+            Me._perform = value
+        End Set
+    End Property
+End Class
