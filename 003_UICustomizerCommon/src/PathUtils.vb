@@ -175,6 +175,12 @@ Public Class PathUtils
     Public Enum RelativePathAttributes As Integer
         File = &H0
         Folder = &H10
+        None = File
+        Relative = File
+        Directory = Folder
+        Prefix = Folder
+        Windows = Folder
+        ToFolder = Folder
     End Enum
 
 #End Region

@@ -77,6 +77,10 @@ Public Class TraceService
         End If
 
     End Sub
+    Public Shared Sub WriteLine(ByVal message As String)
+        InfoTrace.TraceEvent(TraceEventType.Information, 0, message)
+    End Sub
+
     Public Shared Sub Shutdown()
         _infoSource.Close()
         _exceptionSource.Close()

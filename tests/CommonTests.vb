@@ -1,0 +1,24 @@
+Imports UICustomizer.Common
+Imports Xunit
+
+Public Class CommonTests
+
+    <Fact>
+    Public Sub RelativePathGoesThroughTheNativeStandIn()
+        Assert.Equal("./Shell/Index.xml", PathUtils.RelativePath("/a/b/cfg", "/a/b/cfg/Shell/Index.xml", 3, PathUtils.RelativePathAttributes.Directory, PathUtils.RelativePathAttributes.None))
+        Assert.Equal("../other/Core.config", PathUtils.RelativePath("/a/b/cfg/Test.config", "/a/b/other/Core.config", 3, PathUtils.RelativePathAttributes.File, PathUtils.RelativePathAttributes.File))
+    End Sub
+
+    <Fact>
+    Public Sub RelativePathKeepsAPathBeyondTheParentDepth()
+        Assert.Equal("/x/y/Core.config", PathUtils.RelativePath("/a/b/c/d", "/x/y/Core.config", 2))
+    End Sub
+
+    <Fact>
+    Public Sub CompactPathFitsThePathKeepingItsFileName()
+        Assert.Equal("/short/a.config", PathUtils.CompactPath("/short/a.config", 40))
+        Dim compacted As String = PathUtils.CompactPath("/home/user/settings/shells/blue/Core.config", 25)
+        Assert.Equal("/home/use.../Core.config", compacted)
+        Assert.Equal(24, compacted.Length)
+    End Sub
+End Class

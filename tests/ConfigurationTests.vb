@@ -1,0 +1,62 @@
+Imports System.Collections.Specialized
+Imports UICustomizer.Configuration
+Imports Xunit
+
+Public Class ConfigurationTests
+    Private ReadOnly data As String = Harness.CopyOfData()
+
+    Public Sub New()
+        Harness.Start()
+    End Sub
+
+    <Fact>
+    Public Sub LoadConfigReadsTitleShellFolderCategoriesGroupsAndOptions()
+        Dim config As ShellConfigFile = ConfigManager.LoadConfig(IO.Path.Combine(data, "Test.config"))
+
+        Assert.Equal("Test Shell", config.Title)
+        Assert.Equal(IO.Path.Combine(data, "Shell"), config.ShellFolder)
+        Assert.Equal("Pick the options, then save.", config.Instructions.Text)
+        Assert.Equal({"Look", "Extras"}, config.Categories.Keys.ToArray)
+        Assert.Equal("Look", config.Categories("Extras").ParentCategory)
+        Assert.False(config.Categories("Extras").StartExpanded)
+        Dim style As cfgGroup = config.Categories("Look").Groups(0)
+        Assert.Equal("Style", style.Name)
+        Assert.True(style.Options.Unique)
+        Assert.Equal({"Plain", "Fancy"}, style.Options.Cast(Of cfgOption).Select(Function(o) o.UniqueID).ToArray)
+    End Sub
+
+    <Fact>
+    Public Sub AConfigWithoutTheRootSectionIsReportedNotThrown()
+        Dim path As String = IO.Path.Combine(data, "NoRoot.config")
+        Dim config As ShellConfigFile = ConfigManager.LoadConfig(path)
+
+        Assert.NotNull(config)
+        Assert.Null(config.Root)
+        Assert.Empty(config.Categories)
+        Assert.Contains(Harness.Logged, Function(ex) ex.Message.Contains("UICustomizer section not found in " & path))
+    End Sub
+
+    <Fact>
+    Public Sub TokensAreReplacedAndUnknownOnesKept()
+        Dim tokens As New StringDictionary
+        tokens("Skin") = "Blue"
+
+        Assert.Equal(IO.Path.Combine(ConfigManager.SettingsFolder, "Blue") & "/%Nope%",
+                     ConfigManager.ReplaceTokens("%SettingsFolder%/%Skin%/%Nope%", tokens))
+    End Sub
+
+    <Fact>
+    Public Sub TheWorkspaceKeepsItsListsThroughASaveAndAReload()
+        Dim path As String = IO.Path.Combine(data, "Workspace.xml")
+        Using created As New UICWorkspaceDocument(path, True)
+            created.Workspace.MRU.ReplaceAllWith(New List(Of String) From {"./b.config", "./a.config"})
+            created.Workspace.LoadedDocuments.Add("./a.config")
+            Assert.True(created.Save)
+        End Using
+
+        Using reloaded As New UICWorkspaceDocument(path)
+            Assert.Equal({"./b.config", "./a.config"}, reloaded.Workspace.MRU.ToList)
+            Assert.Equal({"./a.config"}, reloaded.Workspace.LoadedDocuments.ToList)
+        End Using
+    End Sub
+End Class
