@@ -1,5 +1,9 @@
 Imports System.Threading
 Imports UICustomizer.Diagnostics
+Imports Xunit
+
+' Windows Forms wants one test at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
 ''' What every test starts with: the trace sources started once, as the program does, the
