@@ -40,6 +40,12 @@ Public Module Harness
         End Try
     End Sub
 
+    Public Function LoadXml(ByVal path As String) As Xml.XmlDocument
+        Dim doc As New Xml.XmlDocument
+        doc.Load(path)
+        Return doc
+    End Function
+
     ''' <summary>A fresh copy of the tests' data folder, for a test that changes files.</summary>
     Public Function CopyOfData() As String
         Dim target As String = IO.Path.Combine(IO.Path.GetTempPath, "uic-" & Guid.NewGuid.ToString("N"))

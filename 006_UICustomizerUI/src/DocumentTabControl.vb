@@ -23,7 +23,8 @@ Public Class DocumentTabControl
 
   Private Sub CustomInit()
 
-    '//Set up the file marked as dirty image
+    '//Set up the file marked as dirty image, where the Windows Forms assembly holds one
+    If GetType(Control).Assembly.GetManifestResourceInfo(GetType(Control).Namespace & ".DataGridRow.pencil.bmp") Is Nothing Then Return
     Dim bm As New Bitmap(GetType(Control), "DataGridRow.pencil.bmp")
     ' The pencil image is an embedded resource of the Windows Forms assembly, found through
     ' GetType(Control).
