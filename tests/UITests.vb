@@ -92,6 +92,8 @@ Public Class UITests
         Assert.False(All(Of BaseRadioButton)(look)(0).UICOptionElement.Selected)
         Assert.True(CBool(doc.IsDirty))
         Assert.Same(tabs.DirtyImage, doc.Tab.Image)
+        Dim strip As TabStrip = All(Of TabStrip)(tabs).Single
+        strip.DrawToBitmap(New Bitmap(strip.Width, strip.Height), strip.ClientRectangle)
 
         All(Of NumericUpDown)(look).Single.Value = 14
         Assert.True(doc.SaveChanges(silent:=True))

@@ -79,7 +79,7 @@ Friend Class TabStripProfessionalRenderer
 
         ' Always rendered by the base class, including for non-tab items, with the possibly
         ' adjusted rectangle.
-        MyBase.OnRenderItemImage(New ToolStripItemImageRenderEventArgs(e.Graphics, e.Item, r))
+        MyBase.OnRenderItemImage(New ToolStripItemImageRenderEventArgs(e.Graphics, e.Item, e.Image, r))
 
     End Sub
 

@@ -1,0 +1,72 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Class SplashScreen
+    Inherits System.Windows.Forms.Form
+
+    'Form overrides dispose to clean up the component list.
+    <System.Diagnostics.DebuggerNonUserCode()> _
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        Try
+            If disposing AndAlso components IsNot Nothing Then
+                components.Dispose()
+            End If
+        Finally
+            MyBase.Dispose(disposing)
+        End Try
+    End Sub
+
+    'Required by the Windows Form Designer
+    Private components As System.ComponentModel.IContainer
+
+    'NOTE: The following procedure is required by the Windows Form Designer
+    'It can be modified using the Windows Form Designer.  
+    'Do not modify it using the code editor.
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        Me.ApplicationTitle = New System.Windows.Forms.Label()
+        Me.Version = New System.Windows.Forms.Label()
+        Me.Copyright = New System.Windows.Forms.Label()
+        Me.SuspendLayout()
+        '
+        'ApplicationTitle
+        '
+        Me.ApplicationTitle.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.ApplicationTitle.Font = New System.Drawing.Font("Microsoft Sans Serif", 18.0!, System.Drawing.FontStyle.Bold)
+        Me.ApplicationTitle.Name = "ApplicationTitle"
+        Me.ApplicationTitle.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
+        '
+        'Version
+        '
+        Me.Version.Dock = System.Windows.Forms.DockStyle.Bottom
+        Me.Version.Name = "Version"
+        Me.Version.Size = New System.Drawing.Size(360, 24)
+        Me.Version.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
+        '
+        'Copyright
+        '
+        Me.Copyright.Dock = System.Windows.Forms.DockStyle.Bottom
+        Me.Copyright.Name = "Copyright"
+        Me.Copyright.Size = New System.Drawing.Size(360, 24)
+        Me.Copyright.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
+        '
+        'SplashScreen
+        '
+        Me.BackColor = System.Drawing.SystemColors.InactiveCaption
+        Me.ClientSize = New System.Drawing.Size(360, 180)
+        Me.ControlBox = False
+        Me.Controls.Add(Me.ApplicationTitle)
+        Me.Controls.Add(Me.Version)
+        Me.Controls.Add(Me.Copyright)
+        Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedSingle
+        Me.MaximizeBox = False
+        Me.MinimizeBox = False
+        Me.Name = "SplashScreen"
+        Me.ShowInTaskbar = False
+        Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen
+        Me.ResumeLayout(False)
+
+    End Sub
+    Friend WithEvents ApplicationTitle As System.Windows.Forms.Label
+    Friend WithEvents Version As System.Windows.Forms.Label
+    Friend WithEvents Copyright As System.Windows.Forms.Label
+
+End Class
