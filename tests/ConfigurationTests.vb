@@ -37,6 +37,19 @@ Public Class ConfigurationTests
     End Sub
 
     <Fact>
+    Public Sub TheSavedSettingsPathIsKeptInTheConfigFile()
+        Dim backup As String = IO.Path.Combine(IO.Path.GetTempPath, "Backups", "TestSaved.xml")
+        Using config As ShellConfigFile = ConfigManager.LoadConfig(IO.Path.Combine(data, "Test.config"))
+            config.SavedSettings = backup
+        End Using
+
+        Using reloaded As ShellConfigFile = ConfigManager.LoadConfig(IO.Path.Combine(data, "Test.config"))
+            Assert.Equal(backup, reloaded.SavedSettings)
+        End Using
+        Assert.Empty(Harness.Logged.OfType(Of InvalidCastException))
+    End Sub
+
+    <Fact>
     Public Sub TokensAreReplacedAndUnknownOnesKept()
         Dim tokens As New StringDictionary
         tokens("Skin") = "Blue"

@@ -376,7 +376,7 @@ Public Class UICXMLDocument
         foundAttribute = Nothing
         Try
             If Not nodeToUpdate Is Nothing Then
-                foundAttribute = nodeToUpdate.Attributes.Item(attribName)
+                foundAttribute = nodeToUpdate.Attributes.ItemOf(attribName)
                 If foundAttribute Is Nothing Then
                     foundAttribute = nodeToUpdate.OwnerDocument.CreateAttribute(attribName)
                     nodeToUpdate.Attributes.Append(foundAttribute)
