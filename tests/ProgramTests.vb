@@ -48,7 +48,8 @@ Public Class ProgramTests
         Assert.True(Documents(main).LoadConfig(otherConfig))
         main.Close()
 
-        Dim workspaceFile As String = PathUtils.FullPath(Global.System.Configuration.ConfigurationManager.AppSettings("WorkspaceFile"), "")
+        Dim settings As Global.System.Configuration.Configuration = Global.System.Configuration.ConfigurationManager.OpenExeConfiguration(Global.System.Configuration.ConfigurationUserLevel.None)
+        Dim workspaceFile As String = PathUtils.FullPath(settings.AppSettings.Settings("WorkspaceFile").Value, "")
         Using saved As New UICWorkspaceDocument(workspaceFile)
             Assert.Equal({testConfig, otherConfig}, saved.Workspace.LoadedDocuments.ToList)
             Assert.Equal({otherConfig, testConfig}, saved.Workspace.MRU.ToList)
