@@ -94,6 +94,19 @@ Public Class ShellMgmtTests
     End Sub
 
     <Fact>
+    Public Sub SaveAddsTheAnimationsOfTheAnimationSetThatAnOptionIncludes()
+        Harness.Logged.Clear()
+        Assert.True(Load())
+        Group("Look", "Style").Options.Select("Fancy")
+
+        Assert.True(manager.Save())
+
+        Dim names As IEnumerable(Of String) = ShellFile("SkinInfo.xml").SelectNodes("//AnimationDefinition/@filename").Cast(Of XmlNode).Select(Function(n) n.Value)
+        Assert.Equal({"Glow.xml", "Halo.xml", "Sparkle.xml"}, names.OrderBy(Function(n) n))
+        Assert.Empty(Harness.Logged)
+    End Sub
+
+    <Fact>
     Public Sub SaveRemovesTheWindowsAndAnimationsOfTheUnselectedOptionOfAUniqueGroup()
         Assert.True(Load())
         Group("Look", "Style").Options.Select("Fancy")

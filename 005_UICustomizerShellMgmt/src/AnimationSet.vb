@@ -73,7 +73,7 @@ Public Class AnimationSetCollection
     ''' none. The requested name must not be Nothing, and a set with a Nothing name makes the
     ''' comparison throw when it is reached.
     ''' </summary>
-    Public Overloads ReadOnly Property Item(ByVal animationSetName As String) As AnimationSet
+    Default Public Overloads ReadOnly Property Item(ByVal animationSetName As String) As AnimationSet
         Get
             matchName = animationSetName
             Return Me.Find(AddressOf MatchByName)
