@@ -8,15 +8,19 @@ Imports Xunit
 ''' <summary>
 ''' What every test starts with: the trace sources started once, as the program does, the
 ''' exceptions the code reports recorded, and the modal dialogs it shows (message boxes, the
-''' save dialog) answered with Answer instead of waiting for a user.
+''' save dialog) answered with Answer instead of waiting for a user, after OnDialog, when a test
+''' sets it, has done its part in the dialog.
 ''' </summary>
 Public Module Harness
     Public ReadOnly Logged As New List(Of Exception)
     Public Answer As DialogResult = DialogResult.No
+    Public OnDialog As Action(Of Form)
     Public ReadOnly Asked As New List(Of String)
     Private _watcher As Threading.Timer
 
     Public Sub Start()
+        Answer = DialogResult.No
+        OnDialog = Nothing
         SyncLock Logged
             If _watcher IsNot Nothing Then Return
             TraceService.Startup()
@@ -30,7 +34,9 @@ Public Module Harness
             For Each dialog As Form In Application.OpenForms.Cast(Of Form).ToList
                 If dialog.Modal AndAlso dialog.Visible Then
                     dialog.BeginInvoke(New MethodInvoker(Sub()
+                                                             If dialog.DialogResult <> DialogResult.None Then Return
                                                              Asked.Add(dialog.Text)
+                                                             If OnDialog IsNot Nothing Then OnDialog(dialog)
                                                              dialog.DialogResult = Answer
                                                          End Sub))
                 End If
@@ -39,6 +45,15 @@ Public Module Harness
             ' The list of open forms changed while it was read: the next tick looks again.
         End Try
     End Sub
+
+    Public Function All(Of T As Control)(ByVal root As Control) As List(Of T)
+        Dim result As New List(Of T)
+        For Each child As Control In root.Controls
+            If TypeOf child Is T Then result.Add(DirectCast(child, T))
+            result.AddRange(All(Of T)(child))
+        Next
+        Return result
+    End Function
 
     Public Function LoadXml(ByVal path As String) As Xml.XmlDocument
         Dim doc As New Xml.XmlDocument

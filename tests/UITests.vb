@@ -31,15 +31,6 @@ Public Class UITests
         Return tabs.TabPages(0)
     End Function
 
-    Private Shared Function All(Of T As Control)(ByVal root As Control) As List(Of T)
-        Dim result As New List(Of T)
-        For Each child As Control In root.Controls
-            If TypeOf child Is T Then result.Add(DirectCast(child, T))
-            result.AddRange(All(Of T)(child))
-        Next
-        Return result
-    End Function
-
     Private Shared Function Panel(ByVal page As DocumentTabPage, ByVal category As String) As BaseCategoryPanel
         Return All(Of CategoryPanelController)(page)(0)(category)
     End Function
