@@ -32,14 +32,8 @@ Public Class ProgramTests
         Harness.All(Of BaseCheckBox)(page).Single(Function(c) c.Text = "Bold").Checked = True
     End Sub
 
-    Private Shared Function Documents(ByVal main As Form) As DocumentTabControl
-        Return main.Controls.OfType(Of DocumentTabControl).Single
-    End Function
-
-    Private Shared Function RecentFiles(ByVal main As Form) As List(Of String)
-        Dim fileMenu As ToolStripMenuItem = DirectCast(main.MainMenuStrip.Items(0), ToolStripMenuItem)
-        Dim recent As ToolStripMenuItem = fileMenu.DropDownItems.OfType(Of ToolStripMenuItem).Single(Function(i) i.Name = "MRUToolstripItem")
-        Return recent.DropDownItems.OfType(Of ToolStripMenuItem).Where(Function(i) i.Name <> "ClearListToolStripMenuItem").Select(Function(i) i.ToolTipText).ToList
+    Private Shared Function RecentFiles(ByVal main As frmMain) As List(Of String)
+        Return main.MRUToolstripItem.DropDownItems.OfType(Of ToolStripMenuItem).Where(Function(i) i.Name <> "ClearListToolStripMenuItem").Select(Function(i) i.ToolTipText).ToList
     End Function
 
     <Fact>
@@ -47,8 +41,8 @@ Public Class ProgramTests
         Using main As New frmMain
             main.Show()
 
-            Assert.Equal({testConfig}, Documents(main).OpenFiles)
-            Assert.Equal("Test Shell", Documents(main).TabPages(0).Text)
+            Assert.Equal({testConfig}, main.Documents.OpenFiles)
+            Assert.Equal("Test Shell", main.Documents.TabPages(0).Text)
             ' The stored list, with the document just reopened moved to the front.
             Assert.Equal({testConfig, otherConfig}, RecentFiles(main))
             Assert.StartsWith("UI Customizer (v", main.Text)
@@ -59,7 +53,7 @@ Public Class ProgramTests
     Public Sub ExitKeepsTheOpenDocumentsAndTheRecentFilesInTheWorkspaceFile()
         Dim main As New frmMain
         main.Show()
-        Assert.True(Documents(main).LoadConfig(otherConfig))
+        Assert.True(main.Documents.LoadConfig(otherConfig))
         main.Close()
 
         Dim settings As Global.System.Configuration.Configuration = Global.System.Configuration.ConfigurationManager.OpenExeConfiguration(Global.System.Configuration.ConfigurationUserLevel.None)
