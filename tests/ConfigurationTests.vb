@@ -1,5 +1,6 @@
 Imports System.Collections.Specialized
 Imports UICustomizer.Configuration
+Imports UICustomizer.Diagnostics
 Imports Xunit
 
 Public Class ConfigurationTests
@@ -58,6 +59,31 @@ Public Class ConfigurationTests
                      ConfigManager.ReplaceTokens("%SettingsFolder%/%Skin%/%Nope%", tokens))
     End Sub
 
+    ''' <summary>Runs in a domain of its own, whose config file holds the version-1 setting.</summary>
+    Private Shared Sub StartConfigManager()
+        TraceService.Startup()
+        Assert.NotNull(ConfigManager.SettingsFolder)
+    End Sub
+
+    <Fact>
+    Public Sub AVersion1SettingIsUpgradedWhenTheWorkspaceSettingAndFileExist()
+        Dim settings As String = IO.Path.Combine(data, "Upgrade.config")
+        Dim workspace As String = IO.Path.Combine(data, "CustomizerWorkspace.xml")
+        IO.File.WriteAllText(workspace, "<Workspace />")
+        IO.File.WriteAllText(settings, String.Format("<configuration><appSettings><add key=""ConfigRootSection"" value=""UICustomizer"" />" &
+            "<add key=""WorkspaceFile"" value=""{0}"" /><add key=""CoreOptionsConfig"" value=""{1}"" /><add key=""CoreShellFolder"" value=""{2}"" />" &
+            "</appSettings></configuration>", workspace, IO.Path.Combine(data, "Test.config"), IO.Path.Combine(data, "Shell")))
+        Dim domain As AppDomain = AppDomain.CreateDomain("Upgrade", Nothing, New AppDomainSetup With {.ApplicationBase = AppDomain.CurrentDomain.BaseDirectory, .ConfigurationFile = settings})
+        Try
+            domain.DoCallBack(AddressOf StartConfigManager)
+        Finally
+            AppDomain.Unload(domain)
+        End Try
+
+        Assert.Null(Harness.LoadXml(settings).SelectSingleNode("//add[@key='CoreOptionsConfig']"))
+        Assert.Equal("./Shell", Harness.LoadXml(IO.Path.Combine(data, "Test.config")).SelectSingleNode("//UICustomizer/@shellFolder").Value)
+    End Sub
+
     <Fact>
     Public Sub TheWorkspaceKeepsItsListsThroughASaveAndAReload()
         Dim path As String = IO.Path.Combine(data, "Workspace.xml")
@@ -70,6 +96,18 @@ Public Class ConfigurationTests
         Using reloaded As New UICWorkspaceDocument(path)
             Assert.Equal({"./b.config", "./a.config"}, reloaded.Workspace.MRU.ToList)
             Assert.Equal({"./a.config"}, reloaded.Workspace.LoadedDocuments.ToList)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AWorkspaceWithoutItsRecentFilesElementKeepsThePathsItIsGiven()
+        Dim path As String = IO.Path.Combine(data, "Workspace.xml")
+        IO.File.WriteAllText(path, "<Workspace><LoadedDocs /></Workspace>")
+
+        Using workspace As New UICWorkspaceDocument(path)
+            workspace.Workspace.MRU.ReplaceAllWith(New List(Of String) From {"./b.config"})
+            workspace.Workspace.MRU.Add("./a.config")
+            Assert.Equal({"./b.config", "./a.config"}, workspace.Workspace.MRU.ToList)
         End Using
     End Sub
 End Class

@@ -201,6 +201,7 @@ Public Class ConfigManager
                 Else : Return False
                 End If
             End If
+            Return True
         Catch ex As Exception
             TraceService.HandleException(ex, MethodInfo.GetCurrentMethod, True)
             Return False

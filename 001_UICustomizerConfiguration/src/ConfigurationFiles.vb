@@ -420,7 +420,7 @@ Public MustInherit Class FilePathElementList
     End Function
 
 
-    Protected Overridable Function GetListNode(ByVal parent As XmlDocument) As XmlNode
+    Protected Overridable Function GetListNode(ByVal parent As XmlNode) As XmlNode
         If parent Is Nothing Then Return Nothing
 
         Return parent.SelectSingleNode(Me.NodeTag)
@@ -530,6 +530,8 @@ Public MustInherit Class FilePathElementList
         ' saved.
         If Me.Parent IsNot Nothing Then
             element.Create(Me.Parent.OwnerDocument, text)
+        Else
+            element.Path = text
         End If
 
         Return element
@@ -566,7 +568,7 @@ Public MustInherit Class FilePathElementList
     End Function
 
     Private Function MatchByPath(ByVal element As FilePathElement) As Boolean
-        Return element.Path.ToLower = Me.matchPath.ToLower
+        Return String.Compare(element.Path, Me.matchPath, True) = 0
     End Function
 End Class
 

@@ -920,7 +920,7 @@ End Class
     End Function
 
     ''' <summary>Expose our base Add as something easier to read</summary>
-    Public Sub Add(ByVal element As cfgFieldDefinition)
+    Public Sub Add(ByVal element As cfgFieldSet)
         BaseAdd(element)
     End Sub
 
