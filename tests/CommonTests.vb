@@ -21,4 +21,24 @@ Public Class CommonTests
         Assert.Equal("/home/use.../Core.config", compacted)
         Assert.Equal(24, compacted.Length)
     End Sub
+
+    <Fact>
+    Public Sub SaveReportsAFileThatCannotBeWritten()
+        Harness.Start()
+        Dim folder As String = Harness.CopyOfData()
+        Using doc As New UICXMLDocument(IO.Path.Combine(folder, "Shell", "index.xml"))
+            IO.Directory.Delete(IO.Path.Combine(folder, "Shell"), True)
+            Assert.False(doc.Save())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TheFileDialogsOpenWithNoStartPath()
+        Harness.Start()
+        Harness.Answer = DialogResult.Cancel
+
+        Assert.Null(PathUtils.BrowseOpenFile("", "XML Files|*.xml", "Restore", True))
+        Assert.Null(PathUtils.BrowseSaveFile("", "XML Files|*.xml", "Backup", False))
+        Assert.Equal({"Restore", "Backup"}, Harness.Asked.Skip(Harness.Asked.Count - 2))
+    End Sub
 End Class

@@ -71,7 +71,7 @@ Public Class PathUtils
         If mustCreateRelative Then
             'Build the path leading from pathFrom to pathTo.
             'See http://msdn.microsoft.com/en-us/library/bb773748(VS.85).aspx#shlwapi_43
-            WinAPI.PathRelativePathTo(relativePathTo, pathFrom, attributeFrom, pathTo, attributeTo)
+            If WinAPI.PathRelativePathTo(relativePathTo, pathFrom, attributeFrom, pathTo, attributeTo) = 0 Then Return pathTo
         End If
         Return relativePathTo.ToString
     End Function
@@ -125,7 +125,7 @@ Public Class PathUtils
         With browser
             .CheckFileExists = checkExist
             .CheckPathExists = True
-            .InitialDirectory = Path.GetDirectoryName(startPath)
+            If Not String.IsNullOrEmpty(startPath) Then .InitialDirectory = Path.GetDirectoryName(startPath)
             .FileName = Path.GetFileName(startPath)
             .Filter = filter
             .Title = title
@@ -154,7 +154,7 @@ Public Class PathUtils
             .ValidateNames = True
             .CheckFileExists = checkExist
             .CheckPathExists = True
-            .InitialDirectory = Path.GetDirectoryName(startPath)
+            If Not String.IsNullOrEmpty(startPath) Then .InitialDirectory = Path.GetDirectoryName(startPath)
             .FileName = Path.GetFileName(startPath)
             .Filter = filter
             .Title = title

@@ -202,7 +202,7 @@ Public Class UICXMLDocument
     ''' </summary>
     ''' <remarks>Uses temp file for precaution</remarks>
     Public Overridable Function Save() As Boolean
-        Dim saved As Boolean = True
+        Dim saved As Boolean = False
 
         If SaveToTemp() Then
             saved = ReplaceDocWithTemp()
@@ -377,11 +377,11 @@ Public Class UICXMLDocument
         Try
             If Not nodeToUpdate Is Nothing Then
                 foundAttribute = nodeToUpdate.Attributes.ItemOf(attribName)
-                If foundAttribute Is Nothing Then
+                If foundAttribute Is Nothing AndAlso createIfRequired Then
                     foundAttribute = nodeToUpdate.OwnerDocument.CreateAttribute(attribName)
                     nodeToUpdate.Attributes.Append(foundAttribute)
                 End If
-                foundAttribute.Value = value
+                If Not foundAttribute Is Nothing Then foundAttribute.Value = value
             End If
         Catch ex As Exception
             TraceService.HandleException(ex, CType(MethodBase.GetCurrentMethod(), MethodInfo), True)
