@@ -77,6 +77,28 @@ Public Class ShellMgmtTests
     End Sub
 
     <Fact>
+    Public Sub SelectionsAndLookupsDoNotDependOnEarlierCalls()
+        Assert.True(Load())
+        Dim clock As OptionCollection = Group("Extras", "Clock").Options
+
+        clock.Select("Seconds")
+        Assert.NotNull(clock("Seconds"))
+
+        clock.Select("Clock")
+        clock.Select("Clock")
+        clock.UnSelect(clock("Clock"))
+        Assert.False(clock.IsSelected("Clock"))
+    End Sub
+
+    <Fact>
+    Public Sub AChoiceTakesInTheSetConditionsThatDifferFromItsOwn()
+        Assert.True(Load())
+        Dim choice As LoadSelectChoice = Group("Look", "Font").Options.LoadSelectChoices(0)
+
+        Assert.Equal({"", "//Settings/Font/@bold = 'true'"}, choice.IncludingConditionSet.Select(Function(c) c.IsTrueExpression))
+    End Sub
+
+    <Fact>
     Public Sub SaveAddsTheSelectedOptionsWindowsAnimationsActionsAndValues()
         Assert.True(Load())
         Group("Look", "Style").Options.Select("Fancy")

@@ -25,7 +25,7 @@ Public Class ConditionElement
         _fileName = configCondition.FileName
         ' The expression members are copied once here. Later edits to the configuration object
         ' are not reflected.
-        _isTrue = configCondition.IsFalse
+        _isTrue = configCondition.IsTrue
         _isFalse = configCondition.IsFalse
         _exists = configCondition.Exists
         _notExists = configCondition.NotExists

@@ -22,7 +22,7 @@ Public Class ConditionSetCondition
     Public Sub New(ByVal configCondition As cfgCondition)
         _configCondition = configCondition
         _fileName = configCondition.FileName
-        _isTrue = configCondition.IsFalse
+        _isTrue = configCondition.IsTrue
         _isFalse = configCondition.IsFalse
         _exists = configCondition.Exists
         _notExists = configCondition.NotExists

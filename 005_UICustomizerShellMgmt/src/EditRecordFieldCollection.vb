@@ -54,10 +54,8 @@ Public Class EditRecordFieldCollection
 
     Public Overloads Sub Add(ByVal collection As System.Collections.Generic.IEnumerable(Of EditRecordField))
         For Each item As EditRecordField In collection
-            AssignUniqueName(item)
+            Add(item)
         Next
-
-        AddRange(collection)
     End Sub
 
     Private matchName As String

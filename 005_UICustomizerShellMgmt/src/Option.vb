@@ -43,6 +43,7 @@ Public Class [Option]
 	Friend Overrides Sub Destroy()
 		MyBase.Destroy()
 		_configOption = Nothing
+		dependency = Nothing
 		For Each saveActionSet As SaveActions _
 		 In _saveActionSets
 			saveActionSet.Destroy()

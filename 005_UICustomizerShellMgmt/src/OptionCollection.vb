@@ -111,11 +111,11 @@ Public Class OptionCollection
     End Sub
 
     ''' <summary>
-    ''' Lookup ignores case. matchOnlyIfEnabled keeps whatever value the last Select or
-    ''' IsSelected call left in it.
+    ''' Lookup ignores case and finds disabled options too.
     ''' </summary>
     Default Public Overloads ReadOnly Property Item(ByVal uniqueID As String) As [Option]
         Get
+            matchOnlyIfEnabled = False
             matchName = uniqueID
             Return Find(New Predicate(Of [Option])(AddressOf MatchByName))
         End Get
@@ -264,7 +264,7 @@ Public Class OptionCollection
             End If
 
             option_Renamed.Selected = True
-            SelectedOptions.Add(option_Renamed)
+            If Not SelectedOptions.Contains(option_Renamed) Then SelectedOptions.Add(option_Renamed)
 
 
             programmaticSelectionChg = False

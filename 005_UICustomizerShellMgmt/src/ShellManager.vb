@@ -91,7 +91,7 @@ Public Class ShellManager
             ' passed through this field.
             matchPath = docPath
             doc = loadedDocs.Find(AddressOf MatchByDocPath)
-            If doc Is Nothing Then doc = LoadDocument(docPath)
+            If doc Is Nothing AndAlso loadIfNecessary Then doc = LoadDocument(docPath)
         Catch ex As Exception
             ' Errors are reported and Nothing is returned, so callers only ever check for
             ' Nothing.
@@ -101,7 +101,7 @@ Public Class ShellManager
     End Function
 
     Public Function GetDocument(node As XmlNode, Optional loadIfNecessary As Boolean = True) As UICXMLDocument
-        Return GetDocument(URIToLocalPath(node.BaseURI))
+        Return GetDocument(URIToLocalPath(node.BaseURI), loadIfNecessary)
     End Function
 
     Private Function LoadDocument(fullPath As String) As UICXMLDocument
