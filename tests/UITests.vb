@@ -31,6 +31,12 @@ Public Class UITests
         Return tabs.TabPages(0)
     End Function
 
+    Private Function CopyOfTestConfig(ByVal name As String) As String
+        Dim path As String = IO.Path.Combine(data, name)
+        IO.File.Copy(IO.Path.Combine(data, "Test.config"), path)
+        Return path
+    End Function
+
     Private Shared Function Panel(ByVal page As DocumentTabPage, ByVal category As String) As BaseCategoryPanel
         Return All(Of CategoryPanelController)(page)(0)(category)
     End Function
@@ -68,6 +74,8 @@ Public Class UITests
         Assert.Equal({"Bold"}, All(Of BaseCheckBox)(look).Select(Function(c) c.Text).ToArray)
         Dim record As DynamicRecordPanel = All(Of DynamicRecordPanel)(look).Single
         Assert.Equal("Sans", FieldBox(record).Text)
+        ' The field's column is as wide as its header, behind the column of the record's label.
+        Assert.True(FieldBox(record).Width >= All(Of Label)(record).Single(Function(l) l.Text = "Font name").PreferredWidth)
         Assert.Equal(12D, All(Of NumericUpDown)(record).Single.Value)
     End Sub
 
@@ -139,24 +147,44 @@ Public Class UITests
     <Fact>
     Public Sub SelectingAndClosingPagesKeepTheTabsInStep()
         Dim first As DocumentTabPage = Page()
-        Dim other As String = IO.Path.Combine(data, "Other.config")
-        IO.File.Copy(IO.Path.Combine(data, "Test.config"), other)
-        Assert.True(tabs.LoadConfig(other))
+        Dim third As String = CopyOfTestConfig("Third.config")
+        Assert.True(tabs.LoadConfig(CopyOfTestConfig("Other.config")))
+        Assert.True(tabs.LoadConfig(third))
         Dim second As DocumentTabPage = tabs.TabPages(1)
+        Dim last As DocumentTabPage = tabs.TabPages(2)
         Dim strip As TabStrip = All(Of TabStrip)(tabs).Single
 
-        Assert.Equal(1, tabs.SelectedIndex)
-        Assert.Same(second.Tab, strip.SelectedTab)
+        Assert.Equal(2, tabs.SelectedIndex)
+        Assert.Same(last.Tab, strip.SelectedTab)
         first.Tab.PerformClick()
         Assert.Equal(0, tabs.SelectedIndex)
         Assert.True(first.Tab.Checked)
-        Assert.False(second.Tab.Checked)
+        Assert.False(last.Tab.Checked)
 
+        ' Closing a page that is not selected leaves the selected one shown.
+        tabs.ClosePage(second)
+        Assert.Same(first, tabs.SelectedTab)
+        Assert.True(first.Visible)
+
+        ' Closing a page before the selected one moves the selected index down with it.
+        last.Tab.PerformClick()
         tabs.ClosePage(first)
         Assert.Equal(1, tabs.TabCount)
         Assert.Equal(0, tabs.SelectedIndex)
-        Assert.Same(second, tabs.SelectedTab)
-        Assert.Equal({second.Tab}, strip.Items.Cast(Of ToolStripItem).ToArray)
-        Assert.Equal({other}, tabs.OpenFiles)
+        Assert.Same(last, tabs.SelectedTab)
+        Assert.Equal({last.Tab}, strip.Items.Cast(Of ToolStripItem).ToArray)
+        Assert.Equal({third}, tabs.OpenFiles)
+    End Sub
+
+    <Fact>
+    Public Sub CloseAllClosesEveryPageButOneThatIsKeptOpen()
+        Dim first As DocumentTabPage = Page()
+        Assert.True(tabs.LoadConfig(CopyOfTestConfig("Other.config")))
+        All(Of BaseCheckBox)(Panel(first, "Look"))(0).Checked = True
+        Harness.Answer = DialogResult.Cancel
+
+        tabs.CloseAll()
+
+        Assert.Equal({first}, tabs.TabPages)
     End Sub
 End Class

@@ -289,12 +289,14 @@ Public Class BaseCategoryPanel
     ''' </summary>
     Protected Overridable Sub SerializeControl(ByVal c As Control, _
                     ByVal writer As XmlWriter)
+        Dim elementOpen As Boolean = False
         Try
             If TypeOf c Is IUICElement Then
                 DirectCast(c, IUICElement).WriteXml(writer)
             ElseIf Utilities.HasUICDescendant(c) AndAlso Not String.IsNullOrEmpty(c.Name) Then
                 'create a new element
                 writer.WriteStartElement("Element")
+                elementOpen = True
                 'add key attr
                 writer.WriteAttributeString("key", c.Name)
                 'add visible and enabled attributes
@@ -326,7 +328,8 @@ Public Class BaseCategoryPanel
 
         Catch e As Exception
             ' Errors are reported and swallowed so one failing control does not stop the other
-            ' siblings from being written.
+            ' siblings from being written; its element is closed so they are not nested in it.
+            If elementOpen Then writer.WriteEndElement()
             TraceService.HandleException(New Exception("Error serializing control " & _
                             c.Name & " for category " & Me.Category.Name, e), DirectCast(MethodBase.GetCurrentMethod, MethodInfo), True)
         End Try
@@ -348,9 +351,13 @@ Public Class BaseCategoryPanel
         If reader.MoveToContent() = XmlNodeType.Element Then
             SettingsSerializer.DeserializeAttributes(Me, reader)
             If reader.ReadToDescendant("Element") Then
-                DeserializeControl(Me, reader.ReadSubtree)
+                Using subtree As XmlReader = reader.ReadSubtree
+                    DeserializeControl(Me, subtree)
+                End Using
                 While reader.ReadToNextSibling("Element")
-                    DeserializeControl(Me, reader.ReadSubtree)
+                    Using subtree As XmlReader = reader.ReadSubtree
+                        DeserializeControl(Me, subtree)
+                    End Using
                 End While
             End If
         End If
@@ -375,7 +382,9 @@ Public Class BaseCategoryPanel
             Exit Sub
         ElseIf TypeOf c Is IXmlSerializable Then
             ' Self-serializing controls get their own subtree and handle their own children.
-            DirectCast(c, IXmlSerializable).ReadXml(reader.ReadSubtree)
+            Using subtree As XmlReader = reader.ReadSubtree
+                DirectCast(c, IXmlSerializable).ReadXml(subtree)
+            End Using
         Else
             'everything else should get serialized
             'handle attributes
@@ -383,9 +392,13 @@ Public Class BaseCategoryPanel
             'handle children recursive
             If reader.ReadToDescendant("Element") Then
                 ' c becomes the parent, so nested keys are looked up under the matched control.
-                DeserializeControl(c, reader.ReadSubtree)
+                Using subtree As XmlReader = reader.ReadSubtree
+                    DeserializeControl(c, subtree)
+                End Using
                 While reader.ReadToNextSibling("Element")
-                    DeserializeControl(c, reader.ReadSubtree)
+                    Using subtree As XmlReader = reader.ReadSubtree
+                        DeserializeControl(c, subtree)
+                    End Using
                 End While
             End If
         End If

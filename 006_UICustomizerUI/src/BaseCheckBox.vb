@@ -130,9 +130,13 @@ Public Class BaseCheckBox
         End If
         SettingsSerializer.DeserializeAttributes(Me, reader)
         If reader.ReadToDescendant("Element") Then
-            DeserializeControl(Me, reader.ReadSubtree)
+            Using subtree As XmlReader = reader.ReadSubtree
+                DeserializeControl(Me, subtree)
+            End Using
             While reader.ReadToNextSibling("Element")
-                DeserializeControl(Me, reader.ReadSubtree)
+                Using subtree As XmlReader = reader.ReadSubtree
+                    DeserializeControl(Me, subtree)
+                End Using
             End While
         End If
     End Sub
@@ -150,7 +154,9 @@ Public Class BaseCheckBox
         If c Is Nothing Then
             Exit Sub
         ElseIf TypeOf c Is IXmlSerializable Then
-            DirectCast(c, IXmlSerializable).ReadXml(reader.ReadSubtree)
+            Using subtree As XmlReader = reader.ReadSubtree
+                DirectCast(c, IXmlSerializable).ReadXml(subtree)
+            End Using
         End If
     End Sub
 

@@ -242,9 +242,13 @@ Partial Public Class BaseFlowLayoutPanel
             ' Each child Element gets its own subtree reader, so a child cannot read past its own
             ' element and the loop resumes at the next sibling.
             If reader.ReadToDescendant("Element") Then
-                Me.DeserializeControl(Me, reader.ReadSubtree())
+                Using subtree As System.Xml.XmlReader = reader.ReadSubtree()
+                    Me.DeserializeControl(Me, subtree)
+                End Using
                 While reader.ReadToNextSibling("Element")
-                    Me.DeserializeControl(Me, reader.ReadSubtree())
+                    Using subtree As System.Xml.XmlReader = reader.ReadSubtree()
+                        Me.DeserializeControl(Me, subtree)
+                    End Using
                 End While
             End If
         End If
@@ -256,7 +260,9 @@ Partial Public Class BaseFlowLayoutPanel
         If reader.MoveToContent = System.Xml.XmlNodeType.Element AndAlso Not String.IsNullOrEmpty(reader.Item("key")) Then
             Dim c As Control = Utilities.FindControl(reader.Item("key"), parent)
             If Not c Is Nothing AndAlso TypeOf c Is System.Xml.Serialization.IXmlSerializable Then
-                DirectCast(c, System.Xml.Serialization.IXmlSerializable).ReadXml(reader.ReadSubtree())
+                Using subtree As System.Xml.XmlReader = reader.ReadSubtree()
+                    DirectCast(c, System.Xml.Serialization.IXmlSerializable).ReadXml(subtree)
+                End Using
             End If
         End If
     End Sub

@@ -185,8 +185,12 @@ Partial Public Class BaseGroupBox
     Friend Overridable Overloads Sub AddOptions(ByVal group As OptionGroup) Implements IInternalUICOptionPanel.AddOptions
 
         ' Clearing first makes a rebuild replace the old option controls instead of appending to
-        ' them.
+        ' them; the old ones are disposed.
+        Dim oldControls As Control() = Me.Controls.Cast(Of Control).ToArray
         Me.Controls.Clear()
+        For Each c As Control In oldControls
+            c.Dispose()
+        Next
 
         If group Is Nothing Then
             Me.DrawFrame = True
@@ -257,9 +261,8 @@ Partial Public Class BaseGroupBox
             For Each c As Control In Me.Controls
                 anyEnabled = anyEnabled Or c.Enabled
             Next
-            ' Visible is assigned only when it differs; an empty panel, or one with only disabled
-            ' options, is hidden.
-            If Me.Visible <> anyEnabled Then Me.Visible = anyEnabled
+            ' An empty panel, or one with only disabled options, is hidden.
+            Me.Visible = anyEnabled
             Me.ResumeLayout(False)
         Else
             Me.Visible = True
@@ -298,9 +301,13 @@ Partial Public Class BaseGroupBox
             ' Each child Element is read through its own subtree reader, so it cannot consume its
             ' siblings.
             If reader.ReadToDescendant("Element") Then
-                Me.DeserializeControl(Me, reader.ReadSubtree())
+                Using subtree As System.Xml.XmlReader = reader.ReadSubtree()
+                    Me.DeserializeControl(Me, subtree)
+                End Using
                 While reader.ReadToNextSibling("Element")
-                    Me.DeserializeControl(Me, reader.ReadSubtree())
+                    Using subtree As System.Xml.XmlReader = reader.ReadSubtree()
+                        Me.DeserializeControl(Me, subtree)
+                    End Using
                 End While
             End If
         End If
@@ -312,7 +319,9 @@ Partial Public Class BaseGroupBox
         If reader.MoveToContent = System.Xml.XmlNodeType.Element AndAlso Not String.IsNullOrEmpty(reader.Item("key")) Then
             Dim c As Control = Utilities.FindControl(reader.Item("key"), parent)
             If Not c Is Nothing AndAlso TypeOf c Is System.Xml.Serialization.IXmlSerializable Then
-                DirectCast(c, System.Xml.Serialization.IXmlSerializable).ReadXml(reader.ReadSubtree())
+                Using subtree As System.Xml.XmlReader = reader.ReadSubtree()
+                    DirectCast(c, System.Xml.Serialization.IXmlSerializable).ReadXml(subtree)
+                End Using
             End If
         End If
     End Sub

@@ -326,10 +326,14 @@ Partial Public Class BasePanel
             ' ReadSubtree limits each child reader to one Element, so a child cannot read past
             ' its own end.
             If reader.ReadToDescendant("Element") Then
-                DeserializeControl(Me, reader.ReadSubtree)
+                Using subtree As System.Xml.XmlReader = reader.ReadSubtree
+                    DeserializeControl(Me, subtree)
+                End Using
 
                 While reader.ReadToNextSibling("Element")
-                    DeserializeControl(Me, reader.ReadSubtree)
+                    Using subtree As System.Xml.XmlReader = reader.ReadSubtree
+                        DeserializeControl(Me, subtree)
+                    End Using
                 End While
 
             End If
@@ -345,7 +349,9 @@ Partial Public Class BasePanel
         If reader.MoveToContent = System.Xml.XmlNodeType.Element AndAlso Not String.IsNullOrEmpty(reader("key")) Then
             Dim c As Control = Utilities.FindControl(reader("key"), parent)
             If c IsNot Nothing AndAlso TypeOf c Is IXmlSerializable Then
-                DirectCast(c, IXmlSerializable).ReadXml(reader.ReadSubtree)
+                Using subtree As System.Xml.XmlReader = reader.ReadSubtree
+                    DirectCast(c, IXmlSerializable).ReadXml(subtree)
+                End Using
             End If
         End If
     End Sub

@@ -129,10 +129,14 @@ Partial Public Class BaseRadioButton
             Serialization.SettingsSerializer.DeserializeAttributes(Me, reader)
 
             If reader.ReadToDescendant("Element") Then
-                DeserializeControl(Me, reader.ReadSubtree)
+                Using subtree As System.Xml.XmlReader = reader.ReadSubtree
+                    DeserializeControl(Me, subtree)
+                End Using
 
                 While reader.ReadToNextSibling("Element")
-                    DeserializeControl(Me, reader.ReadSubtree)
+                    Using subtree As System.Xml.XmlReader = reader.ReadSubtree
+                        DeserializeControl(Me, subtree)
+                    End Using
                 End While
 
             End If
@@ -144,7 +148,9 @@ Partial Public Class BaseRadioButton
         If reader.MoveToContent = System.Xml.XmlNodeType.Element AndAlso Not String.IsNullOrEmpty(reader("key")) Then
             Dim c As Control = Utilities.FindControl(reader("key"), parent)
             If c IsNot Nothing AndAlso TypeOf c Is IXmlSerializable Then
-                DirectCast(c, IXmlSerializable).ReadXml(reader.ReadSubtree)
+                Using subtree As System.Xml.XmlReader = reader.ReadSubtree
+                    DirectCast(c, IXmlSerializable).ReadXml(subtree)
+                End Using
             End If
         End If
     End Sub

@@ -227,16 +227,15 @@ Public Class BaseTabControl
 
           End If
 
+          ' SelectPage stores the index and raises SelectedIndexChanged, also when the page at
+          ' value is the one already selected.
           If value < 0 OrElse value >= _pages.Count Then
-            Me.SelectedTab = Nothing
+            Me.SelectPage(Nothing)
 
           Else
-            Me.SelectedTab = _pages(value)
+            Me.SelectPage(_pages(value))
 
           End If
-
-
-          Me.OnSelectedIndexChanged(EventArgs.Empty)
 
 
         End If
@@ -294,13 +293,13 @@ Public Class BaseTabControl
   End Sub
 
   ''' <summary>
-  ''' Always closes the first page because each removal moves the rest down; the loop count is fixed
-  ''' before the first close.
+  ''' Closes each page that was open when it was called, in order; a page that vetoes its close
+  ''' stays open and the rest are still closed.
   ''' </summary>
   Public Sub CloseAll(Optional ByVal queryCanClosePage As Boolean = True)
 
-    For Index As Integer = 0 To Me.TabPages.Count - 1
-      Me.ClosePage(Me.TabPages(0), queryCanClosePage)
+    For Each page As TabStripPage In Me.TabPages.ToArray
+      Me.ClosePage(page, queryCanClosePage)
     Next
 
 
@@ -409,7 +408,7 @@ Public Class BaseTabControl
     '//This ambientalize the new page.
     If Me.Site IsNot Nothing AndAlso _
        Me.Site.Container IsNot Nothing AndAlso _
-       page.Site.Container IsNot Me.Site.Container Then
+       (page.Site Is Nothing OrElse page.Site.Container IsNot Me.Site.Container) Then
 
       Me.Site.Container.Add(page)
 
@@ -427,8 +426,8 @@ Public Class BaseTabControl
   Protected Overridable Sub SelectPage(ByVal newPage As TabStripPage)
 
     '//Set the visible state of the pages
-    If newPage IsNot Nothing Then newPage.Visible = True
     If _selectedPage IsNot Nothing Then _selectedPage.Visible = False
+    If newPage IsNot Nothing Then newPage.Visible = True
 
     '//The the old page is gone, set the new page
     _selectedPage = newPage

@@ -47,7 +47,7 @@ Partial Public Class CenteredFlowLayoutPanel
                 ' Example: targetWidth 384 and a 100-wide control with a 3+3 margin (106). The
                 ' first control on a row goes to (384-106)/2 = 139. The next one shifts it
                 ' left by 53 to 86 and is placed at its right edge, 186.
-                Dim newLoc As New Point(Math.Max((targetWidth - nextControlWidth) / 2, MoveControlsLeft(nextControlWidth / 2, leftControlsOnThisLine)), startY + c.Margin.Top)
+                Dim newLoc As New Point(Math.Max((targetWidth - nextControlWidth) / 2 + Me.Padding.Left, MoveControlsLeft(nextControlWidth / 2, leftControlsOnThisLine)), startY + c.Margin.Top)
 
                 ' ResumeLayout(False) moves the child without running a layout pass inside it.
                 c.SuspendLayout()

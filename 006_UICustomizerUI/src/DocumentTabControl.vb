@@ -250,6 +250,9 @@ Public Class DocumentTabControl
                         '//Load any included files that exist
                         Me.LoadIncludeFiles(page.OptionsManager.Includes.ToArray, page.OptionsManager.ShellManager.ShellFolder, configFilePath)
 
+                    Else
+                        RemovePageHandlers(page)
+                        page.Dispose()
                     End If
 
                 Else

@@ -331,13 +331,14 @@ Public Class DocumentTabPage
             Me.Cursor = Cursors.Default
 
             If Not silent Then
-                If exceptionCount = 0 Then
+                If retVal AndAlso exceptionCount = 0 Then
                     MsgBox("Changes saved", MsgBoxStyle.Information, "UI Customizer")
                 Else
                     MsgBox("Some changes have been saved, but errors were encountered. Please see the Exception Trace Log for details.", MsgBoxStyle.Exclamation, "UI Customizer")
                 End If
             End If
         Catch ex As Exception
+            Me.Cursor = Cursors.Default
             TraceService.HandleException(ex, MethodInfo.GetCurrentMethod, Not silent)
         Finally
             ' The handler is removed in Finally so repeated saves never attach more than one

@@ -42,10 +42,14 @@ Public Class DynamicCategoryPanel
 #Region " Add new Option(s) "
     Protected Overrides Sub AddGroups(ByVal category As UICustomizer.ShellMgmt.OptionCategory)
         ' Clearing first lets this run again for another category without keeping controls
-        ' from the previous one.
+        ' from the previous one, which are disposed.
+        Dim oldControls As Control() = Me.OptionsLayoutPanel.Controls.Cast(Of Control).Concat(Me.CheckboxLayoutPanel.Controls.Cast(Of Control)).Concat(Me.CenterLayoutPanel.Controls.Cast(Of Control)).ToArray
         Me.OptionsLayoutPanel.Controls.Clear()
         Me.CheckboxLayoutPanel.Controls.Clear()
         Me.CenterLayoutPanel.Controls.Clear()
+        For Each c As Control In oldControls
+            c.Dispose()
+        Next
         If category IsNot Nothing AndAlso category.OptionGroups.Count > 0 Then
             For Each group As ShellMgmt.OptionGroup In category.OptionGroups
                 AddGroup(group)

@@ -407,6 +407,9 @@ Public Class DynamicRecordPanel : Inherits BasePanel
         ''' Disposes every row, which disposes their non-spacer fields and controls.
         ''' </summary>
         Public Sub Reset()
+            For Each label As Label In _headerRow
+                If label IsNot Nothing Then label.Dispose()
+            Next
             _headerRow.Clear()
             _columnWidths.Clear()
 
@@ -456,13 +459,13 @@ Public Class DynamicRecordPanel : Inherits BasePanel
             For c As Integer = 0 To HeaderRow.Count - 1
                 Dim label As Label = HeaderRow(c)
 
-                If label IsNot Nothing Then
-                    Dim width As Integer = label.PreferredSize.Width
-                    If c >= _columnWidths.Count Then
-                        Me.ColumnWidths.Add(width)
-                    Else
-                        Me.ColumnWidths(c) = Math.Max(Me.ColumnWidths(c), width)
-                    End If
+                ' A column with no header label still takes its place, with width 0.
+                Dim width As Integer = 0
+                If label IsNot Nothing Then width = label.PreferredSize.Width
+                If c >= _columnWidths.Count Then
+                    Me.ColumnWidths.Add(width)
+                Else
+                    Me.ColumnWidths(c) = Math.Max(Me.ColumnWidths(c), width)
                 End If
             Next
 
@@ -884,9 +887,13 @@ Public Class DynamicRecordPanel : Inherits BasePanel
             ' Each Element child is read through its own subtree reader, so a record cannot read
             ' past its element.
             If reader.ReadToDescendant("Element") Then
-                DeserializeRecord(Me, reader.ReadSubtree)
+                Using subtree As XmlReader = reader.ReadSubtree
+                    DeserializeRecord(Me, subtree)
+                End Using
                 While reader.ReadToNextSibling("Element")
-                    DeserializeRecord(Me, reader.ReadSubtree)
+                    Using subtree As XmlReader = reader.ReadSubtree
+                        DeserializeRecord(Me, subtree)
+                    End Using
                 End While
             End If
 
@@ -902,7 +909,9 @@ Public Class DynamicRecordPanel : Inherits BasePanel
         If reader.MoveToContent = XmlNodeType.Element AndAlso Not String.IsNullOrEmpty(reader("key")) Then
             Dim row As RecordInfo = tableData.GetTableRow(reader("key"))
             If row IsNot Nothing Then
-                row.ReadXml(reader.ReadSubtree)
+                Using subtree As XmlReader = reader.ReadSubtree
+                    row.ReadXml(subtree)
+                End Using
             End If
         End If
     End Sub

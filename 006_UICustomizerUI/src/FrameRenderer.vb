@@ -112,9 +112,10 @@ Public Class FrameRenderer
                 ' The caption area is clipped out so the border is not drawn through the text.
                 ' The previous clip is restored afterwards.
                 If textRect.Width > 0 AndAlso textRect.Height > 0 Then
-                    Dim textRegion As New Region(rect)
-                    textRegion.Exclude(textRect)
-                    g.SetClip(textRegion, CombineMode.Replace)
+                    Using textRegion As New Region(rect)
+                        textRegion.Exclude(textRect)
+                        g.SetClip(textRegion, CombineMode.Replace)
+                    End Using
                 End If
 
                 ' The light rectangle is drawn first, then shifted up-left by one pixel for
@@ -126,6 +127,7 @@ Public Class FrameRenderer
                 g.DrawRectangle(darkBorder, borderRect)
 
                 g.SetClip(oldClip, CombineMode.Replace)
+                oldClip.Dispose()
 
             End Using
         End Using

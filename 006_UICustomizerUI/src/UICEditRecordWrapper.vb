@@ -49,6 +49,7 @@ Public Class UICEditRecordWrapper
     Overloads Sub Insert(ByVal index As Integer, ByVal item As UICEditFieldWrapper)
         Me.AddHandlers(item)
         MyBase.Insert(index, item)
+        Me.RaiseDirtyChanged()
     End Sub
 
     Overloads Sub Add(ByVal item As UICEditFieldWrapper)
@@ -127,6 +128,7 @@ Public Class UICEditRecordWrapper
         Dim oldCount As Integer = MyBase.Count
 
         For Each item As UICEditFieldWrapper In Me
+            Me.RemoveDirtyField(item)
             Me.RemoveHandlers(item)
         Next
 
@@ -264,12 +266,16 @@ Public Class UICEditRecordWrapper
            OrElse reader.MoveToContent <> XmlNodeType.Element _
            OrElse Not reader.ReadToDescendant("Element") Then Exit Sub
 
-        ' ReadSubtree limits each field to its own element, so ReadToNextSibling resumes after
-        ' it.
-        Me.DeserializeField(reader.ReadSubtree())
+        ' Each field reads its own element through a subtree reader, closed before
+        ' ReadToNextSibling resumes after that element.
+        Using subtree As XmlReader = reader.ReadSubtree()
+            Me.DeserializeField(subtree)
+        End Using
 
         Do While reader.ReadToNextSibling("Element")
-            Me.DeserializeField(reader.ReadSubtree())
+            Using subtree As XmlReader = reader.ReadSubtree()
+                Me.DeserializeField(subtree)
+            End Using
         Loop
     End Sub
 
