@@ -384,7 +384,6 @@ Public Class ConfigManager
             If Not String.IsNullOrEmpty(tokenizedString) AndAlso tokenizedString.Contains("%") Then
                 Dim pattern As String = "%\w+%"
                 Dim matches As MatchCollection = Regex.Matches(tokenizedString, pattern)
-                Dim definedTokens As New Collections.Specialized.StringDictionary
                 If matches.Count > 0 Then
                     For Each currMatch As Match In matches
                         Dim currToken As String = currMatch.Value.Replace("%", "")
@@ -433,7 +432,6 @@ Public Class ConfigManager
             If Not String.IsNullOrEmpty(tokenizedString) AndAlso tokenizedString.Contains("%") Then
                 Dim pattern As String = "%\w+%"
                 Dim matches As MatchCollection = Regex.Matches(tokenizedString, pattern)
-                Dim definedTokens As New Collections.Specialized.StringDictionary
                 If matches.Count > 0 Then
                     For Each currMatch As Match In matches
                         Dim currToken As String = currMatch.Value.Replace("%", "")

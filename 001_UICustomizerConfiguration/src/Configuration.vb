@@ -850,7 +850,7 @@ Public Class cfgValueRecordCollection
     End Function
 
     Protected Overrides Function GetElementKey(ByVal element As System.Configuration.ConfigurationElement) As Object
-        Return DirectCast(element, cfgValueRecord).GetHashCode
+        Return element.GetHashCode
     End Function
 
     Overloads Sub Add(ByVal element As cfgValueRecord)
@@ -1036,7 +1036,7 @@ Public Class cfgWindowSet
 
     Protected Overrides Function GetElementKey(ByVal element As ConfigurationElement) As Object
         ' Window entries are keyed by hash code, not by any of their attributes.
-        Return CType(element, cfgWindowDefinition).GetHashCode
+        Return element.GetHashCode
     End Function
 
 
@@ -1138,7 +1138,7 @@ Public Class cfgWindowDefCollection
 
     Protected Overrides Function GetElementKey(ByVal element As ConfigurationElement) As Object
         ' Keyed the same way as in cfgWindowSet.
-        Return CType(element, cfgWindowDefinition).GetHashCode
+        Return element.GetHashCode
     End Function
 
 

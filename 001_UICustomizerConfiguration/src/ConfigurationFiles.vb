@@ -559,12 +559,12 @@ Public MustInherit Class FilePathElementList
     End Property
 
     Public Function ToList() As Generic.List(Of String)
-        Dim l As New Generic.List(Of String)
+        Dim paths As New Generic.List(Of String)
         For Each element As FilePathElement In Me
-            l.Add(element.Path)
+            paths.Add(element.Path)
         Next
 
-        Return l
+        Return paths
     End Function
 
     Private Function MatchByPath(ByVal element As FilePathElement) As Boolean

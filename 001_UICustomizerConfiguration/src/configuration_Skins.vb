@@ -57,7 +57,7 @@ Public Class cfgAnimationDefCollection
         ByVal element As ConfigurationElement) As Object
         ' The key is the element's own hash code, not one of its attributes, so no attribute of an
         ' AnimationDefinition serves as its lookup key in this set.
-        Return CType(element, cfgAnimationDefinition).GetHashCode
+        Return element.GetHashCode
     End Function
 
 End Class
@@ -167,7 +167,7 @@ Public Class cfgAnimationSet
         ByVal element As ConfigurationElement) As Object
         ' The key is the element's hash code rather than an attribute, so definitions in a set are
         ' not found by file name or directory.
-        Return CType(element, cfgAnimationDefinition).GetHashCode
+        Return element.GetHashCode
     End Function
 
     ''' <summary>Expose our base Add as something easier to read</summary>
@@ -364,10 +364,9 @@ Public Class cfgCategory
     <ConfigurationProperty("startExpanded", DefaultValue:=True, IsKey:=False, IsRequired:=False)> _
     Public Property StartExpanded As Boolean
         Get
-            ' The stored value goes through CStr before CBool, so it must convert to a Boolean.
             ' When the attribute is absent the default True applies, so categories start expanded
             ' unless told otherwise.
-            Return CBool(CStr(Me.Item("startExpanded")))
+            Return CBool(Me.Item("startExpanded"))
         End Get
         Set(ByVal value As Boolean)
             Me.Item("startExpanded") = value
@@ -593,7 +592,7 @@ Public Class cfgConditionSet
         ByVal element As ConfigurationElement) As Object
         ' The key is the element's hash code, since a When entry has no key attribute and all its
         ' attributes may be empty.
-        Return CType(element, cfgCondition).GetHashCode
+        Return element.GetHashCode
     End Function
 
     ''' <summary>Expose our base Add as something easier to read</summary>
