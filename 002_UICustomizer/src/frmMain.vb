@@ -127,9 +127,9 @@ Public Class frmMain
         Else
             MRUToolstripItem.DropDownItems.Insert(LastMRUItemIndex + 1, newMRU)
         End If
-        ' Holds the list to nine entries. A tenth item (index 9) is dropped at once. While
-        ' loading, that is the item just appended, so only the first nine stored paths survive.
-        If LastMRUItemIndex >= 9 Then
+        ' Holds the list to MRU_LENGTH entries. One more item is dropped at once. While loading,
+        ' that is the item just appended, so only the first MRU_LENGTH stored paths survive.
+        If LastMRUItemIndex >= ConfigManager.MRU_LENGTH Then
             MRUToolstripItem.DropDownItems.RemoveAt(LastMRUItemIndex)
         End If
         MRUToolstripItem.Enabled = True
@@ -438,19 +438,17 @@ Public Class frmMain
                     Me.WindowState = FormWindowState.Normal
                 End If
             Else
-                Dim pid1, pid2 As Integer
-                Dim x, y As Integer
-                x = 0
+                Dim myThreadId, activeThreadId As Integer
+                Dim myProcessId, activeProcessId As Integer
                 ' The return value of GetWindowThreadProcessId is the thread id, which
                 ' AttachThreadInput needs. Sharing input with the active window's thread lets
                 ' SetForegroundWindow succeed while another window has focus. The link is undone
                 ' straight after.
-                pid1 = WinAPI.GetWindowThreadProcessId(Me.Handle, x)
-                y = 0
-                pid2 = WinAPI.GetWindowThreadProcessId(activeWin, y)
-                WinAPI.AttachThreadInput(pid2, pid1, True)
+                myThreadId = WinAPI.GetWindowThreadProcessId(Me.Handle, myProcessId)
+                activeThreadId = WinAPI.GetWindowThreadProcessId(activeWin, activeProcessId)
+                WinAPI.AttachThreadInput(activeThreadId, myThreadId, True)
                 WinAPI.SetForegroundWindow(Me.Handle)
-                WinAPI.AttachThreadInput(pid2, pid1, False)
+                WinAPI.AttachThreadInput(activeThreadId, myThreadId, False)
                 If Me.WindowState = FormWindowState.Minimized Then
                     Me.WindowState = FormWindowState.Normal
                 End If
