@@ -502,7 +502,7 @@ Public Class UICXMLDocument
     End Sub
 
     Private Function ExtractNodeTagFromComment(ByVal comment As String) As String
-        Dim regExpr As Object = "(?<tag><\w+.*?>)"
+        Dim regExpr As String = "(?<tag><\w+.*?>)"
         Dim matchResults As System.Text.RegularExpressions.Match = System.Text.RegularExpressions.Regex.Match(comment, regExpr)
 
         If matchResults.Success Then
