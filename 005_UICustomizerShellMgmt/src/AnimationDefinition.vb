@@ -33,11 +33,11 @@ Public Class AnimationDefinition
         End Set
     End Property
 
-    Property Directory() As Object
+    Property Directory() As String
         Get
             Return _directory
         End Get
-        Set(ByVal value As Object)
+        Set(ByVal value As String)
             _directory = value
         End Set
     End Property

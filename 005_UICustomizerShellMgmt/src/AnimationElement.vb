@@ -54,11 +54,11 @@ Public Class AnimationElement
         End Set
     End Property
 
-    Property Directory() As Object
+    Property Directory() As String
         Get
             Return _directory
         End Get
-        Set(ByVal value As Object)
+        Set(ByVal value As String)
             _directory = value
         End Set
     End Property

@@ -289,18 +289,18 @@ Public Class EditField
 	''' Names are matched case-insensitively. If several attributes match, the last one wins.
 	''' </summary>
 	Private Function GetSrcAttribute(ByVal node As xmlNode) As xmlAttribute
-		Dim a As xmlAttribute = Nothing
+		Dim found As xmlAttribute = Nothing
 
 		Try
-			For Each xa As xmlAttribute In node.Attributes
-				If xa.Name.ToLower = SrcAttrib.ToLower Then
-					a = xa
+			For Each nodeAttrib As xmlAttribute In node.Attributes
+				If nodeAttrib.Name.ToLower = SrcAttrib.ToLower Then
+					found = nodeAttrib
 				End If
 			Next
 		Catch ex As System.Exception
 			TraceService.HandleException(ex, System.Reflection.MethodBase.GetCurrentMethod, True)
 		End Try
-		Return a
+		Return found
 	End Function
 
 	Protected Overridable Sub LoadFieldDef(ByVal name As String)

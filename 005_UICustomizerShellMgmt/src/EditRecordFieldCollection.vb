@@ -129,7 +129,7 @@ Public Class EditRecordFieldCollection
 
             Dim idx As Int32
 
-            Dim b As Boolean
+            Dim nameIsFree As Boolean
             Dim testName As String
 
             If String.IsNullOrEmpty(baseName) Then baseName = "field"
@@ -138,7 +138,7 @@ Public Class EditRecordFieldCollection
 
             i = 1
 
-            Do Until b
+            Do Until nameIsFree
                 i += 1
                 nameExists = False
                 For idx = 0 To Me.Count - 1
@@ -150,7 +150,7 @@ Public Class EditRecordFieldCollection
                         idx = Count
                     End If
                 Next
-                b = Not nameExists
+                nameIsFree = Not nameExists
             Loop
             newField.Name = testName
         Catch ex As Exception

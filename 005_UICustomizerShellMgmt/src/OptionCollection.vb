@@ -55,9 +55,9 @@ Public Class OptionCollection
         End If
     End Sub
     Friend Sub Destroy()
-        For Each option_Renamed As [Option] In Me
-            option_Renamed.Destroy()
-        Next option_Renamed
+        For Each opt As [Option] In Me
+            opt.Destroy()
+        Next opt
         Clear()
 
         Me._whenNoneSelected.Destroy()
@@ -68,20 +68,20 @@ Public Class OptionCollection
         Me._parentGroup = Nothing
     End Sub
 
-    Private Sub AddOptionHandlers(ByVal option_Renamed As [Option])
+    Private Sub AddOptionHandlers(ByVal opt As [Option])
 
-        If option_Renamed IsNot Nothing Then
-            AddHandler option_Renamed.EnabledChanged, AddressOf Option_EnabledChanged
-            AddHandler option_Renamed.SelectedChanged, AddressOf Option_SelectedChanged
+        If opt IsNot Nothing Then
+            AddHandler opt.EnabledChanged, AddressOf Option_EnabledChanged
+            AddHandler opt.SelectedChanged, AddressOf Option_SelectedChanged
         End If
 
     End Sub
-    Private Sub RemoveOptionHandlers(ByVal option_Renamed As [Option])
+    Private Sub RemoveOptionHandlers(ByVal opt As [Option])
 
-        If option_Renamed IsNot Nothing Then
+        If opt IsNot Nothing Then
             Try
-                RemoveHandler option_Renamed.EnabledChanged, AddressOf Option_EnabledChanged
-                RemoveHandler option_Renamed.SelectedChanged, AddressOf Option_SelectedChanged
+                RemoveHandler opt.EnabledChanged, AddressOf Option_EnabledChanged
+                RemoveHandler opt.SelectedChanged, AddressOf Option_SelectedChanged
             Catch ex As Exception
 
             End Try
@@ -117,21 +117,21 @@ Public Class OptionCollection
         Get
             matchOnlyIfEnabled = False
             matchName = uniqueID
-            Return Find(New Predicate(Of [Option])(AddressOf MatchByName))
+            Return Find(AddressOf MatchByName)
         End Get
     End Property
 
-    Public Shadows Sub Add(ByVal option_Renamed As [Option])
-        If option_Renamed IsNot Nothing Then
-            AddOptionHandlers(option_Renamed)
+    Public Shadows Sub Add(ByVal opt As [Option])
+        If opt IsNot Nothing Then
+            AddOptionHandlers(opt)
         End If
-        MyBase.Add(option_Renamed)
+        MyBase.Add(opt)
     End Sub
     Public Shadows Sub AddRange(ByVal collection As System.Collections.Generic.IEnumerable(Of [Option]))
 
-        For Each option_Renamed As [Option] In collection
-            If option_Renamed IsNot Nothing Then
-                AddOptionHandlers(option_Renamed)
+        For Each opt As [Option] In collection
+            If opt IsNot Nothing Then
+                AddOptionHandlers(opt)
             End If
         Next
         MyBase.AddRange(collection)
@@ -166,8 +166,8 @@ Public Class OptionCollection
     Public Shadows Sub RemoveAll(ByVal match As Predicate(Of [Option]))
         ' Matches are collected first so their handlers can be removed before the base list
         ' drops them.
-        Dim theipces As System.Collections.Generic.List(Of [Option]) = FindAll(match)
-        For Each piece As [Option] In theipces
+        Dim matches As System.Collections.Generic.List(Of [Option]) = FindAll(match)
+        For Each piece As [Option] In matches
             Me.RemoveOptionHandlers(piece)
         Next
         MyBase.RemoveAll(match)
@@ -221,9 +221,9 @@ Public Class OptionCollection
         Try
             Me.matchOnlyIfEnabled = onlyIfEnabled
             Me.matchName = uniqueID
-            Dim option_Renamed As [Option] = Find(New Predicate(Of [Option])(AddressOf MatchByName))
-            If option_Renamed IsNot Nothing Then
-                [Select](option_Renamed, onlyIfEnabled)
+            Dim opt As [Option] = Find(AddressOf MatchByName)
+            If opt IsNot Nothing Then
+                [Select](opt, onlyIfEnabled)
             End If
 
         Catch ex As System.Exception
@@ -231,13 +231,13 @@ Public Class OptionCollection
         End Try
     End Sub
 
-    Public Sub [Select](ByVal option_Renamed As [Option], Optional ByVal onlyIfEnabled As Boolean = True)
+    Public Sub [Select](ByVal opt As [Option], Optional ByVal onlyIfEnabled As Boolean = True)
 
         Try
 
             ' Returns without change when the option is disabled and onlyIfEnabled is True.
             ' Passing False selects a disabled option.
-            If Not (option_Renamed.Enabled OrElse Not onlyIfEnabled) Then  'We should never try to select an option that is disabled
+            If Not (opt.Enabled OrElse Not onlyIfEnabled) Then  'We should never try to select an option that is disabled
                 Exit Sub
             End If
 
@@ -252,7 +252,7 @@ Public Class OptionCollection
 
 
                 For Each selectedOpt As [Option] In SelectedOptions
-                    If selectedOpt IsNot option_Renamed Then
+                    If selectedOpt IsNot opt Then
                         unSelectList.Add(selectedOpt)
                     End If
                 Next
@@ -263,8 +263,8 @@ Public Class OptionCollection
 
             End If
 
-            option_Renamed.Selected = True
-            If Not SelectedOptions.Contains(option_Renamed) Then SelectedOptions.Add(option_Renamed)
+            opt.Selected = True
+            If Not SelectedOptions.Contains(opt) Then SelectedOptions.Add(opt)
 
 
             programmaticSelectionChg = False
@@ -283,20 +283,20 @@ Public Class OptionCollection
     ''' <summary>
     ''' The flag keeps the option's own change event from coming back into this collection.
     ''' </summary>
-    Public Sub UnSelect(ByVal option_Renamed As [Option])
+    Public Sub UnSelect(ByVal opt As [Option])
         programmaticSelectionChg = True
-        UnSelectInternal(option_Renamed)
+        UnSelectInternal(opt)
         programmaticSelectionChg = False
     End Sub
 
     ''' <summary>
     ''' Callers set programmaticSelectionChg around this call.
     ''' </summary>
-    Private Sub UnSelectInternal(ByVal option_Renamed As [Option])
+    Private Sub UnSelectInternal(ByVal opt As [Option])
         Try
-            option_Renamed.Selected = False
-            If SelectedOptions.Contains(option_Renamed) Then
-                SelectedOptions.Remove(option_Renamed)
+            opt.Selected = False
+            If SelectedOptions.Contains(opt) Then
+                SelectedOptions.Remove(opt)
             End If
 
 
@@ -312,7 +312,7 @@ Public Class OptionCollection
         Get
             matchOnlyIfEnabled = False
             matchName = uniqueID
-            Return SelectedOptions.Exists(New Predicate(Of [Option])(AddressOf MatchByName))
+            Return SelectedOptions.Exists(AddressOf MatchByName)
         End Get
     End Property
 
@@ -321,8 +321,8 @@ Public Class OptionCollection
     ''' Both IDs must be non-null, because ToLower is called on each. The enabled test applies
     ''' only when matchOnlyIfEnabled is True.
     ''' </summary>
-    Private Function MatchByName(ByVal option_Renamed As [Option]) As Boolean
-        Return option_Renamed.UniqueID.ToLower = Me.matchName.ToLower And (option_Renamed.Enabled Or Not Me.matchOnlyIfEnabled)
+    Private Function MatchByName(ByVal opt As [Option]) As Boolean
+        Return opt.UniqueID.ToLower = Me.matchName.ToLower And (opt.Enabled Or Not Me.matchOnlyIfEnabled)
     End Function
 
 End Class

@@ -79,7 +79,7 @@ Public Class OptionGroup
             _showFrame = value
         End Set
     End Property
-    Public ReadOnly Property ShowFrameSpecified() As Object
+    Public ReadOnly Property ShowFrameSpecified() As Boolean
         Get
             Return _showFrameSpecified
         End Get

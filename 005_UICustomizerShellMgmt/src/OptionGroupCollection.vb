@@ -54,7 +54,7 @@ Public Class OptionGroupCollection
     Default Public Overloads ReadOnly Property Item(ByVal name As String) As OptionGroup
         Get
             matchName = name
-            Return Find(New Predicate(Of OptionGroup)(AddressOf MatchByName))
+            Return Find(AddressOf MatchByName)
         End Get
     End Property
 

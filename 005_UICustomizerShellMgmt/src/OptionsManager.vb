@@ -18,7 +18,7 @@ Public Class OptionsManager
     ''' Holds the four values that identify a window entry: the index file, section name,
     ''' section directory and window file name.
     ''' </summary>
-    Private Class WindowDefRecord2
+    Private Class WindowDefRecord
         Public Sub New(ByVal indexFileName As String, ByVal windowSectionName As String, ByVal windowSectionDirectory As String, ByVal windowFileName As String)
             _indexFileName = indexFileName
             _windowSectionName = windowSectionName
@@ -238,7 +238,6 @@ Public Class OptionsManager
     Private Sub SetSelectedOptions(ByVal group As OptionGroup)
         Dim include As Boolean
         Try
-            Dim options As New List(Of [Option])
             With group.Options
                 'Select the options as listed in the LoadSelect element.
                 For Each choice As LoadSelectChoice In .LoadSelectChoices
@@ -364,14 +363,11 @@ Public Class OptionsManager
     ''' </summary>
     Public Function Save() As Boolean
         Try
-            Return If( _
-                SaveWindowDefs() AndAlso _
+            Return SaveWindowDefs() AndAlso _
                 SaveAnimations() AndAlso _
                 SaveEditables() AndAlso _
                 PerformActions() AndAlso _
-                _shellManager.SaveAll(), _
-                True, _
-                False)
+                _shellManager.SaveAll()
         Catch ex As Exception
             TraceService.HandleException(ex, MethodBase.GetCurrentMethod, True)
             Return False
@@ -487,8 +483,7 @@ Public Class OptionsManager
     ''' </summary>
     Private Function AddWindowDefs(ByVal definitions As List(Of WindowElement)) As Boolean
         Dim atts As New Dictionary(Of String, String)
-        Dim selector2 As String
-        Dim newNode As XmlNode
+        Dim windowSelector As String
         Dim selector As String
         Dim retval As Boolean = True
 
@@ -503,13 +498,13 @@ Public Class OptionsManager
                 selector = "//" & definition.WindowSectionName _
                     & "[@directory='" & definition.WindowSectionDirectory & "']"
 
-                selector2 = selector & "/Window[@filename='" & definition.WindowFileName & "']"
+                windowSelector = selector & "/Window[@filename='" & definition.WindowFileName & "']"
 
                 ' XPath compares attribute values case-sensitively, unlike the
                 ' case-insensitive deduplication in MatchWindowDef.
-                If Not _shellManager.NodeExists(definition.IndexFileName, selector2) Then
+                If Not _shellManager.NodeExists(definition.IndexFileName, windowSelector) Then
                     atts("filename") = definition.WindowFileName
-                    newNode = _shellManager.AppendNode(definition.IndexFileName, selector, "Window", atts, String.Empty)
+                    _shellManager.AppendNode(definition.IndexFileName, selector, "Window", atts, String.Empty)
                 End If
             Next
         Catch ex As Exception
@@ -634,7 +629,7 @@ Public Class OptionsManager
 
         Return retval
     End Function
-#Region "Class-Level Annimation Matching Variables, Functions, and Methods"
+#Region "Class-Level Animation Matching Variables, Functions, and Methods"
     ''' <summary>
     ''' These fields pass the item being compared into MatchWindowDef and MatchAnimation,
     ''' because List.Exists calls them with only the list element. Each one must be assigned
@@ -678,8 +673,7 @@ Public Class OptionsManager
 
     Private Function AddAnimations(ByVal definitions As List(Of AnimationElement)) As Boolean
         Dim atts As New Dictionary(Of String, String)
-        Dim selector2 As String
-        Dim newNode As XmlNode
+        Dim animationSelector As String
         Dim selector As String
         Dim retval As Boolean = True
 
@@ -692,11 +686,11 @@ Public Class OptionsManager
                 ' The values must not contain a single quote.
                 selector = "//AnimationDefinitions[@directory='" & definition.Directory & "']"
 
-                selector2 = selector & "/AnimationDefinition[@filename='" & definition.FileName & "']"
+                animationSelector = selector & "/AnimationDefinition[@filename='" & definition.FileName & "']"
 
-                If Not _shellManager.NodeExists(definition.SkinFileName, selector2) Then
+                If Not _shellManager.NodeExists(definition.SkinFileName, animationSelector) Then
                     atts("filename") = definition.FileName
-                    newNode = _shellManager.AppendNode(definition.SkinFileName, selector, "AnimationDefinition", atts, String.Empty)
+                    _shellManager.AppendNode(definition.SkinFileName, selector, "AnimationDefinition", atts, String.Empty)
                 End If
             Next
         Catch ex As Exception
@@ -727,7 +721,6 @@ Public Class OptionsManager
     ''' False.
     ''' </summary>
     Private Function SaveEditables() As Boolean
-        Dim node As XmlNode = Nothing
         Dim retval As Boolean = True
 
         Try
@@ -754,7 +747,6 @@ Public Class OptionsManager
     ''' </summary>
     Private Function PerformActions() As Boolean
         Dim optionCount As Integer
-        Dim match As String = "{.+}"
         Dim retval As Boolean = True
 
         Try

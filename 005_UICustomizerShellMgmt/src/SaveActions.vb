@@ -24,17 +24,17 @@ Public Class SaveActions
     ''' Parent must expose MyGroup. WindowElementCollection reaches it through late binding on
     ''' this Object-typed property to find the group's window sets.
     ''' </summary>
-    Public Sub New(ByVal parent As Object, ByVal configOption As cfgSaveActions)
+    Public Sub New(ByVal parent As Object, ByVal configActions As cfgSaveActions)
         Me._parent = parent
-        Me._configActions = configOption
-        Me._addWindows = New WindowElementCollection(Me, configOption.AddWindows)
-        Me._removeWindows = New WindowElementCollection(Me, configOption.RemoveWindows)
-        Me._addAnimations = New AnimationElementCollection(Me, configOption.AddAnimations)
-        Me._removeAnimations = New AnimationElementCollection(Me, configOption.RemoveAnimations)
-        _extraInfo = configOption.ExtraInfo
-        _whenSelected = configOption.WhenSelected
+        Me._configActions = configActions
+        Me._addWindows = New WindowElementCollection(Me, configActions.AddWindows)
+        Me._removeWindows = New WindowElementCollection(Me, configActions.RemoveWindows)
+        Me._addAnimations = New AnimationElementCollection(Me, configActions.AddAnimations)
+        Me._removeAnimations = New AnimationElementCollection(Me, configActions.RemoveAnimations)
+        _extraInfo = configActions.ExtraInfo
+        _whenSelected = configActions.WhenSelected
 
-        For Each configAction As cfgSaveAction In configOption
+        For Each configAction As cfgSaveAction In configActions
             Add(New SaveAction(Me, configAction))
         Next
 

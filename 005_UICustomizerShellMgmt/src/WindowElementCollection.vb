@@ -98,7 +98,7 @@ Public Class WindowElementCollection
                         matchDef = def
                         ' Duplicate checks also cover windows added from the set earlier in
                         ' this loop.
-                        If Not retCol.Exists(New Predicate(Of WindowElement)(AddressOf MatchWindowDef)) Then
+                        If Not retCol.Exists(AddressOf MatchWindowDef) Then
                             retCol.Add(def.ToWindowElement(Me))
                         End If
                     Next
