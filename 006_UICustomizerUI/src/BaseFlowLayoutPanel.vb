@@ -161,8 +161,8 @@ Partial Public Class BaseFlowLayoutPanel
         Else
             ' ShowFrame is honored only when ShowFrameSpecified is set; otherwise this panel draws
             ' no frame. No option controls are created here.
-            If CBool(group.ShowFrameSpecified) Then
-                Me.DrawFrame = CType(group.ShowFrame, Boolean)
+            If group.ShowFrameSpecified Then
+                Me.DrawFrame = group.ShowFrame
             Else
                 Me.DrawFrame = False
             End If

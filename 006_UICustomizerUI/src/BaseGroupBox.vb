@@ -196,8 +196,8 @@ Partial Public Class BaseGroupBox
             Me.DrawFrame = True
         Else
             ' A frame is drawn unless ShowFrameSpecified is set with ShowFrame false.
-            If CBool(group.ShowFrameSpecified) Then
-                Me.DrawFrame = CType(group.ShowFrame, Boolean)
+            If group.ShowFrameSpecified Then
+                Me.DrawFrame = group.ShowFrame
             Else
                 Me.DrawFrame = True
             End If

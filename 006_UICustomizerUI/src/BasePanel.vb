@@ -233,7 +233,7 @@ Partial Public Class BasePanel
                 gradientBrush.InterpolationColors = colorBlend
                 e.Graphics.FillRectangle(gradientBrush, Me.ClientRectangle)
             Finally
-                If Not gradientBrush Is Nothing Then CType(gradientBrush, IDisposable).Dispose()
+                If Not gradientBrush Is Nothing Then gradientBrush.Dispose()
             End Try
         Else
             MyBase.OnPaintBackground(e)

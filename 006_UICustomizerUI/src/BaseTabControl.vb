@@ -84,8 +84,8 @@ Public Class BaseTabControl
 
       page.Dock = DockStyle.Fill
 
-      If Not _pages.Contains(CType(e.Control, TabStripPage)) Then
-        _pages.Add(CType(e.Control, TabStripPage))
+      If Not _pages.Contains(page) Then
+        _pages.Add(page)
       End If
 
       If page.Tab Is Nothing Then
@@ -100,8 +100,6 @@ Public Class BaseTabControl
       ' Keeping the strip at the back of the z-order makes it dock first, so the filled page takes
       ' the remaining area instead of covering the strip.
       Me.TabStrip.SendToBack()
-
-      page = Nothing
 
 
       If Me.IsHandleCreated Then
@@ -126,10 +124,8 @@ Public Class BaseTabControl
         Me.TabStrip.RemoveTab(page.Tab)
       End If
 
-      page = Nothing
-
-      If _pages.Contains(CType(e.Control, TabStripPage)) Then
-        _pages.Remove(CType(e.Control, TabStripPage))
+      If _pages.Contains(page) Then
+        _pages.Remove(page)
 
         ' Selection is kept by position, not by page. Example: three pages with index 2 selected;
         ' removing page 2 leaves two, so index 1 is selected. With index 0 selected and page 0
@@ -150,7 +146,7 @@ Public Class BaseTabControl
   End Sub
 
   Protected Overridable Sub AddTabStripHandlers(ByVal tabStrip As TabStrip)
-    If tabStrip Is Nothing = False Then
+    If tabStrip IsNot Nothing Then
       AddHandler tabStrip.SelectedTabChanged, AddressOf TabStrip_SelectedTabChanged
       AddHandler tabStrip.TabCloseRequested, AddressOf Me.OnTabCloseRequested
     End If
@@ -158,7 +154,7 @@ Public Class BaseTabControl
   End Sub
 
   Protected Overridable Sub RemoveTabStripHandlers(ByVal tabStrip As TabStrip)
-    If tabStrip Is Nothing = False Then
+    If tabStrip IsNot Nothing Then
       RemoveHandler tabStrip.SelectedTabChanged, AddressOf TabStrip_SelectedTabChanged
       RemoveHandler tabStrip.TabCloseRequested, AddressOf Me.OnTabCloseRequested
     End If
@@ -392,7 +388,7 @@ Public Class BaseTabControl
     End If
 
 
-    page.Text = CStr(IIf(IsNothing(text), IIf(String.IsNullOrEmpty(page.Name), String.Empty, page.Name), text))
+    page.Text = If(IsNothing(text), If(String.IsNullOrEmpty(page.Name), String.Empty, page.Name), text)
 
     Me.AddPage(page)
 

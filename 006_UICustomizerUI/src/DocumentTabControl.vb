@@ -39,7 +39,7 @@ Public Class DocumentTabControl
     ''' FileLoaded or FileClosed.
     ''' </summary>
     Private Sub AddPageHandlers(ByVal page As DocumentTabPage)
-        If page Is Nothing = False Then
+        If page IsNot Nothing Then
             AddHandler page.FileClosed, AddressOf Page_FileClosed
             AddHandler page.FileLoaded, AddressOf Page_FileLoaded
 
@@ -49,7 +49,7 @@ Public Class DocumentTabControl
     End Sub
 
     Private Sub RemovePageHandlers(ByVal page As DocumentTabPage)
-        If page Is Nothing = False Then
+        If page IsNot Nothing Then
             RemoveHandler page.FileClosed, AddressOf Page_FileClosed
             RemoveHandler page.FileLoaded, AddressOf Page_FileLoaded
 
@@ -109,7 +109,7 @@ Public Class DocumentTabControl
     Get
       Dim result As New List(Of DocumentTabPage)
       For Each page As DocumentTabPage In Me.TabPages
-        If CBool(page.IsDirty) Then result.Add(page)
+        If page.IsDirty Then result.Add(page)
 
       Next
 
@@ -135,8 +135,6 @@ Public Class DocumentTabControl
       page.DirtyImage = Me.DirtyImage
       page.CleanImage = Me.CleanImage
 
-      page = Nothing
-
 
     End If
 
@@ -151,7 +149,7 @@ Public Class DocumentTabControl
 
       ' Handlers are detached right after this, so anything the page raises from OnClosed, which
       ' RemovePage calls after removal, is not forwarded.
-      If String.IsNullOrEmpty(page.ConfigFile) = False Then
+      If Not String.IsNullOrEmpty(page.ConfigFile) Then
         RaiseEvent FileClosed(Me, page.ConfigFile)
 
       End If

@@ -74,11 +74,11 @@ Public Class DocumentTabPage
         End Set
     End Property
 
-    Public Property IsDirty
+    Public Property IsDirty As Boolean
         Get
             Return _dirty
         End Get
-        Set(value)
+        Set(value As Boolean)
             _dirty = value
             If Tab IsNot Nothing Then Tab.Dirty = value
         End Set
@@ -199,8 +199,8 @@ Public Class DocumentTabPage
 
     Protected Overrides Sub OnLayout(levent As System.Windows.Forms.LayoutEventArgs)
         MyBase.OnLayout(levent)
-        ' Height is converted to Boolean, so a zero height skips the adjustment.
-        If Not String.IsNullOrEmpty(lblInstructions.Text) AndAlso Me.Height Then
+        ' A zero height skips the adjustment.
+        If Not String.IsNullOrEmpty(lblInstructions.Text) AndAlso Me.Height <> 0 Then
             Dim padding, totalLabelHeight As Integer
             Dim flags As TextFormatFlags = TextFormatFlags.WordBreak
 

@@ -74,7 +74,7 @@ Public Class DynamicCategoryPanel
         Dim optionControlType As ControlTypes = DetermineOptionControlType(options)
         If containerType = GroupContainerTypes.GroupBox Then
             ' When LabelText is empty, the group's Name is used as the caption.
-            Dim groupBox As Control = BuildContainer(containerType, optionControlType, IIf(String.IsNullOrEmpty(options.Parent.LabelText), options.Parent.Name, options.Parent.LabelText))
+            Dim groupBox As Control = BuildContainer(containerType, optionControlType, If(String.IsNullOrEmpty(options.Parent.LabelText), options.Parent.Name, options.Parent.LabelText))
             If groupBox IsNot Nothing Then
                 Utilities.SetProperty(groupBox, "Group", options.Parent)
                 Utilities.SetProperty(groupBox, "OptionsManager", Me.OptionsManager)
@@ -201,14 +201,14 @@ Public Class DynamicCategoryPanel
         ' records had in the input. The first spelling seen becomes the key. ExtraInfo must
         ' not be Nothing, because the dictionary rejects a null key.
         Dim retValue As New Dictionary(Of String, List(Of ShellMgmt.EditRecord))(New CaseInsensitiveEqualityComparer)
-        Dim l As List(Of ShellMgmt.EditRecord) = Nothing
+        Dim group As List(Of ShellMgmt.EditRecord) = Nothing
         Dim subGroups As New List(Of String)
-        For Each e As ShellMgmt.EditRecord In records
-            If Not retValue.TryGetValue(e.ExtraInfo, l) Then
-                l = New List(Of ShellMgmt.EditRecord)
-                retValue.Add(e.ExtraInfo, l)
+        For Each record As ShellMgmt.EditRecord In records
+            If Not retValue.TryGetValue(record.ExtraInfo, group) Then
+                group = New List(Of ShellMgmt.EditRecord)
+                retValue.Add(record.ExtraInfo, group)
             End If
-            l.Add(e)
+            group.Add(record)
         Next
         Return retValue
     End Function

@@ -230,7 +230,6 @@ Public Class DynamicRecordPanel : Inherits BasePanel
                         preferredWidth += (numericMaxFullPixelLen - numericMaxPixelLen)
                     End If
                     nud.ClientSize = New Point(preferredWidth, nud.ClientSize.Height)
-                    nud = Nothing
                 Else
                     ' Other controls get the client width of CharWidth "x" characters; for
                     ' example, CharWidth 8 measures "xxxxxxxx".
@@ -500,7 +499,7 @@ Public Class DynamicRecordPanel : Inherits BasePanel
         End Sub
 
         Private Function GetColumnScreenX(ByVal col As Integer) As Integer
-            Dim x As Integer = Integer.MaxValue
+            Dim screenX As Integer = Integer.MaxValue
 
             For Each row As List(Of FieldInfo) In Table
                 If col < row.Count Then
@@ -508,13 +507,13 @@ Public Class DynamicRecordPanel : Inherits BasePanel
 
                     If fld IsNot Nothing Then
                         With fld.Control
-                            x = Math.Min(x, .PointToScreen(.ClientRectangle.Location).X)
+                            screenX = Math.Min(screenX, .PointToScreen(.ClientRectangle.Location).X)
                         End With
                     End If
                 End If
             Next
 
-            Return x
+            Return screenX
         End Function
 
         ''' <summary>
@@ -776,7 +775,7 @@ Public Class DynamicRecordPanel : Inherits BasePanel
         ' Two columns for the first non-shared label and field, plus one for the record label,
         ' plus the larger of the shared-label and field counts. For example, a record label with 3
         ' shared labels and 4 fields gives 7 slots.
-        Dim maxColCount As Integer = firstCommonCol + IIf(displayRecordLabel, 1, 0) + Math.Max(commonLabels.Count, record.Fields.Count)
+        Dim maxColCount As Integer = firstCommonCol + If(displayRecordLabel, 1, 0) + Math.Max(commonLabels.Count, record.Fields.Count)
         Dim rowInfo As New RecordInfo(New UICEditRecordWrapper(record))
         Dim indentedRowInfos As New List(Of RecordInfo)
         Dim lbl As Label
@@ -847,19 +846,19 @@ Public Class DynamicRecordPanel : Inherits BasePanel
     Private Sub AddHeaders(ByVal labels As List(Of String), ByVal firstLabelCol As Integer)
         Dim lbl As Label
 
-        Dim res As New List(Of Label)
+        Dim headers As New List(Of Label)
         For col As Integer = 1 To firstLabelCol + labels.Count
-            res.Add(Nothing)
+            headers.Add(Nothing)
         Next
 
         ' add specific labels to the right column
         For col As Integer = 0 To labels.Count - 1
             lbl = New Label
             lbl.Text = labels(col)
-            res(firstLabelCol + col) = lbl
+            headers(firstLabelCol + col) = lbl
         Next
 
-        tableData.HeaderRow = res
+        tableData.HeaderRow = headers
 
     End Sub
 

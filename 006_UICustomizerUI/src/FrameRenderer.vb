@@ -32,9 +32,8 @@ Public Class FrameRenderer
         Dim flags As TextFormatFlags
 
         ' A disabled caption uses a darkened copy of the darker of BackColor and
-        ' SystemColors.Control. IIf evaluates both branches, so this is computed even when the
-        ' control is enabled.
-        Dim color As System.Drawing.Color = CType(IIf(control.Enabled, control.ForeColor, ControlPaint.Dark(GetDarkestColor(control.BackColor, SystemColors.Control))), System.Drawing.Color)
+        ' SystemColors.Control.
+        Dim color As System.Drawing.Color = If(control.Enabled, control.ForeColor, ControlPaint.Dark(GetDarkestColor(control.BackColor, SystemColors.Control)))
 
         flags = TextFormatFlags.TextBoxControl Or TextFormatFlags.WordBreak Or _
                 TextFormatFlags.PreserveGraphicsClipping Or _

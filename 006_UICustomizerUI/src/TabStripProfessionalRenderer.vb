@@ -63,23 +63,23 @@ Friend Class TabStripProfessionalRenderer
         Dim Parent As TabStrip = TryCast(e.ToolStrip, TabStrip)
         Dim Item As Tab = TryCast(e.Item, Tab)
 
-        Dim r As Rectangle = e.ImageRectangle
+        Dim imageRect As Rectangle = e.ImageRectangle
 
         If Parent IsNot Nothing AndAlso Item IsNot Nothing Then
 
-            ' An empty image rectangle is passed through unchanged. Otherwise the image sits 4
-            ' pixels past the tab overlap and is IMG_WIDTH wide.
-            If Not r.Size.IsEmpty Then
+            ' An empty image rectangle is passed through unchanged. Otherwise the image sits
+            ' IMG_LEFT_PADDING pixels past the tab overlap and is IMG_WIDTH wide.
+            If Not imageRect.Size.IsEmpty Then
                 'Item seems visible                
-                r.X = Parent.TabOverlap + 4
-                r.Width = IMG_WIDTH
+                imageRect.X = Parent.TabOverlap + IMG_LEFT_PADDING
+                imageRect.Width = IMG_WIDTH
 
             End If
         End If
 
         ' Always rendered by the base class, including for non-tab items, with the possibly
         ' adjusted rectangle.
-        MyBase.OnRenderItemImage(New ToolStripItemImageRenderEventArgs(e.Graphics, e.Item, e.Image, r))
+        MyBase.OnRenderItemImage(New ToolStripItemImageRenderEventArgs(e.Graphics, e.Item, e.Image, imageRect))
 
     End Sub
 
@@ -276,7 +276,6 @@ Friend Class TabStripProfessionalRenderer
 
             End If
         End Using
-        g = Nothing
     End Sub
 
 

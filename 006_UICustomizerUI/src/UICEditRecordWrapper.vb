@@ -109,19 +109,19 @@ Public Class UICEditRecordWrapper
         ' FindAll takes a snapshot, so Remove can run inside the loop. Events are suspended to
         ' raise a single one at the end. The previous flag is restored to keep an outer
         ' suspension in force.
-        Dim theseOnes As Generic.List(Of UICEditFieldWrapper) = MyBase.FindAll(match)
-        Dim orig As Boolean = Me.suspendEvents
+        Dim toRemove As Generic.List(Of UICEditFieldWrapper) = MyBase.FindAll(match)
+        Dim wasSuspended As Boolean = Me.suspendEvents
         Me.suspendEvents = True
-        For Each item As UICEditFieldWrapper In theseOnes
+        For Each item As UICEditFieldWrapper In toRemove
             Me.Remove(item)
         Next
-        Me.suspendEvents = orig
+        Me.suspendEvents = wasSuspended
 
-        If theseOnes.Count > 0 Then
+        If toRemove.Count > 0 Then
             Me.RaiseDirtyChanged()
         End If
 
-        Return theseOnes.Count
+        Return toRemove.Count
     End Function
 
     Overloads Sub Clear()

@@ -18,8 +18,7 @@ Friend Class Utilities
 
         If prop IsNot Nothing Then
 
-            Dim converter As TypeConverter = Nothing
-            converter = TypeDescriptor.GetConverter(prop.PropertyType)
+            Dim converter As TypeConverter = TypeDescriptor.GetConverter(prop.PropertyType)
 
             Try
                 ' Nothing is assigned but still reports False.
